@@ -201,7 +201,7 @@ Public Class ProGPS
         ' The cookie is kept for Unadvise in ReleaseHandles. The connection point itself is
         ' released at once and looked up again there.
         connectionPoint.Advise(Me, igpsReceiverEventsCookie)
-        Marshal.ReleaseComObject(connectionPoint)
+        If Marshal.IsComObject(connectionPoint) Then Marshal.ReleaseComObject(connectionPoint)
         _bHandlesAssigned = True
     End Sub
 
@@ -611,6 +611,9 @@ Finished:
                     Case "DGPSSOURCETYPE"
                         _GPSReceiver.DGPSSettings.SecondarySource = sParts(1)
 
+                    Case "DGPSPOSITIONMODE"
+                        _GPSReceiver.DGPSSettings.PositionMode = sParts(1)
+
                     Case "SMARTSETTINGS"
                         If sParts(1) = "1" Then bSmartMode = True
 
@@ -874,7 +877,7 @@ Finished:
                 Dim connectionPointContainer As IConnectionPointContainer = CType(_GPSReceiver, IConnectionPointContainer)
                 connectionPointContainer.FindConnectionPoint(GetInterfaceGuid(GetType(IGPSReceiverEvents)), connectionPoint)
                 connectionPoint.Unadvise(igpsReceiverEventsCookie)
-                Marshal.ReleaseComObject(connectionPoint)
+                If Marshal.IsComObject(connectionPoint) Then Marshal.ReleaseComObject(connectionPoint)
                 _bHandlesAssigned = False
             End If
         Catch e As Exception
@@ -884,8 +887,8 @@ Finished:
 
     Private Sub ReleaseMarshaledObjects()
         Try
-            Marshal.ReleaseComObject(_GPSReceiver)
-            Marshal.ReleaseComObject(_CoordTransformer)
+            If Marshal.IsComObject(_GPSReceiver) Then Marshal.ReleaseComObject(_GPSReceiver)
+            If Marshal.IsComObject(_CoordTransformer) Then Marshal.ReleaseComObject(_CoordTransformer)
         Catch
             MessageBox.Show("Err releasing Marshall")
         End Try
