@@ -85,6 +85,8 @@ Partial Class ProGPS
         '
         Me.lnkSettings.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Underline)
         Me.lnkSettings.ForeColor = System.Drawing.Color.White
+        Me.lnkSettings.LinkColor = System.Drawing.Color.White
+        Me.lnkSettings.AutoSize = True
         Me.lnkSettings.Location = New System.Drawing.Point(7, 4)
         Me.lnkSettings.Name = "lnkSettings"
         Me.lnkSettings.Size = New System.Drawing.Size(132, 16)
@@ -96,6 +98,8 @@ Partial Class ProGPS
         Me.lnkSim.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkSim.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Underline)
         Me.lnkSim.ForeColor = System.Drawing.Color.White
+        Me.lnkSim.LinkColor = System.Drawing.Color.White
+        Me.lnkSim.AutoSize = True
         Me.lnkSim.Location = New System.Drawing.Point(158, 27)
         Me.lnkSim.Name = "lnkSim"
         Me.lnkSim.Size = New System.Drawing.Size(74, 16)
@@ -210,6 +214,7 @@ Partial Class ProGPS
         '
         Me.lnkDataBytes.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Regular)
         Me.lnkDataBytes.ForeColor = System.Drawing.Color.White
+        Me.lnkDataBytes.LinkColor = System.Drawing.Color.White
         Me.lnkDataBytes.Location = New System.Drawing.Point(180, 35)
         Me.lnkDataBytes.Name = "lnkDataBytes"
         Me.lnkDataBytes.Size = New System.Drawing.Size(61, 19)
@@ -338,6 +343,8 @@ Partial Class ProGPS
         '
         Me.lnkCoordSys.Font = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Underline)
         Me.lnkCoordSys.ForeColor = System.Drawing.Color.White
+        Me.lnkCoordSys.LinkColor = System.Drawing.Color.White
+        Me.lnkCoordSys.AutoSize = True
         Me.lnkCoordSys.Location = New System.Drawing.Point(7, 30)
         Me.lnkCoordSys.Name = "lnkCoordSys"
         Me.lnkCoordSys.Size = New System.Drawing.Size(132, 16)

@@ -1139,6 +1139,7 @@ Finished:
         _SSF.StartFeature(FeatureType.kPoint)
         ' Setting this ID is what lets NewPosition end the point once enough epochs are logged.
         _sSSFFeattureBeingRecorded = sID
+        Return True
 
     End Function
 

@@ -211,7 +211,7 @@ Public Class JobTests
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "jobs" & Now.Ticks)).FullName
         Files(Sim, config:="PPCOUNT=3" & vbLf & "CURRENTJOB=" & Path.Combine(folder, "Site.job"))
         Using h As Host = New Host().Start()
-            h.Gps.StartAutoRecordSSFPoint("TREE1")
+            Assert.True(h.Gps.StartAutoRecordSSFPoint("TREE1"))
             Assert.True(WaitFor(Function() h.Countdown.Contains(0), 8))
             Assert.Equal({2, 1, 0, 0}, h.Countdown)
             File.WriteAllText(Daldarix("K-config.txt"), "CURRENTJOB=" & Path.Combine(folder, "Other.job"))
