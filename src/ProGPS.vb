@@ -630,10 +630,11 @@ Finished:
             If sCommPort = "" Then sCommPort = GuessComPort()
             _GPSReceiver.CommPort = sCommPort
 
-            oReader.Close()
             If bSmartMode Then _GPSReceiver.SmartSettings = True
         Catch e As Exception
             MessageBox.Show("Restore Settings Error: " & e.Message)
+        Finally
+            oReader.Close()
         End Try
 
     End Sub
@@ -723,6 +724,9 @@ Finished:
             oWriter.WriteLine("SIMULATIONLNG=" & _GPSReceiver.SimulationSettings.Longitude.ToString("0.000000"))
             oWriter.WriteLine("SIMULATIONALT=" & _GPSReceiver.SimulationSettings.Altitude.ToString("0.000"))
             oWriter.WriteLine("SIMULATIONRADS=" & _GPSReceiver.SimulationSettings.Radius.ToString("0.0"))
+            Dim sSim As String = "0"
+            If _GPSReceiver.SimulationSettings.IsSimulationEnabled Then sSim = "1"
+            oWriter.WriteLine("SIMULATIONON=" & sSim)
             oWriter.WriteLine("COMMPORT=" + _GPSReceiver.CommPort)
             oWriter.WriteLine("MAXPDOP=" & _GPSReceiver.MaximumPDOPMask)
             oWriter.WriteLine("MAXHDOP=" & _GPSReceiver.MaximumHDOPMask)
@@ -1157,7 +1161,7 @@ Finished:
     End Function
 
     ''' <summary>
-    ''' Unlike StartAutoRecordSSFPoint, this does not set _sSSFFeattureBeingRecorded. The feature
+    ''' Unlike StartAutoRecordSSFPoint, this clears _sSSFFeattureBeingRecorded. The feature
     ''' ends only on a call with bStart False and sID. Returns False when no session is open.
     ''' </summary>
     Public Function RecordSSFFeature(ByRef bStart As Boolean, ByVal bLinear As Boolean, ByVal sID As String) As Boolean
@@ -1167,6 +1171,7 @@ Finished:
             ' Listeners get the full epoch count at the start and 0 at the end.
             RaiseEvent ePPupdate(_iPPepochs)
             If _SSF.IsFeatureInProgress Then _SSF.CancelFeature()
+            _sSSFFeattureBeingRecorded = ""
             If bLinear Then
                 _SSF.StartFeature(FeatureType.kLinear)
             Else
