@@ -41,7 +41,7 @@ Public Class ProGPS
     Dim _sOpenSSFfileForJOB As String = ""
     Dim _sOpenSSFsession As String = ""
     Dim _sTrackLog As String = ""
-    Dim _sSSFFeattureBeingRecorded As String = ""
+    Dim _sSSFFeatureBeingRecorded As String = ""
     Dim _iSecsSinceSSFSizeCheck As Integer
     ''' <summary>
     ''' Timer ticks since the last position; above 45, btnReset is shown.
@@ -388,9 +388,9 @@ Public Class ProGPS
         ' reach zero or below.
         Dim iRemainingEpochs As Integer = _iPPepochs - _SSF.NumberOfPositionsLoggedInFeature()
         RaiseEvent ePPupdate(iRemainingEpochs)
-        ' Only features started by StartAutoRecordSSFPoint set _sSSFFeattureBeingRecorded, so only
+        ' Only features started by StartAutoRecordSSFPoint set _sSSFFeatureBeingRecorded, so only
         ' those end themselves here once enough epochs are logged.
-        If _SSF.IsFeatureInProgress And _sSSFFeattureBeingRecorded <> "" Then
+        If _SSF.IsFeatureInProgress And _sSSFFeatureBeingRecorded <> "" Then
             If iRemainingEpochs <= 0 Then
                 SaveAutoRecordSSFPoint()
                 RaiseEvent ePPupdate(0)
@@ -430,7 +430,7 @@ Finished:
     End Function
 
     Private Sub RestoreSettings()
-        Dim sDevice As String
+        Dim sLine As String
         Dim oReader As StreamReader
         Dim bSmartMode As Boolean
         Dim sINIFile As String
@@ -439,7 +439,7 @@ Finished:
         ' A missing settings file throws here, before the Try. pelritoLoadGPS catches it.
         oReader = New StreamReader(sINIFile)
 
-        sDevice = ""
+        sLine = ""
         bSmartMode = False
         ' ok this is a bit kludge-y, as multi feature config is managedin SF, not unit
         ' so just restore the configs to the standards once on opening program or changing device
@@ -452,11 +452,11 @@ Finished:
         _GPSReceiver.DOPType = DOPTypeCode.kAutomatic
         Try
             Do While oReader.Peek <> -1
-                sDevice = oReader.ReadLine()
+                sLine = oReader.ReadLine()
                 ' Only the text between the first and second "=" is used. A line with no "=" has
                 ' no sParts(1) and throws, which ends the whole restore through the Catch below.
                 ' Empty values are skipped, so the receiver keeps its current setting.
-                Dim sParts() As String = sDevice.Split("="c)
+                Dim sParts() As String = sLine.Split("="c)
                 If sParts(1) Is Nothing Then Continue Do
                 If sParts(1) = "" Then Continue Do
                 Select Case sParts(0).ToUpper
@@ -670,7 +670,7 @@ Finished:
     ''' Updates the entry for iSatNum in place if one exists, otherwise appends it, so the list
     ''' never holds a satellite twice.
     ''' </summary>
-    Private Sub SetSBSSatelite(iSatNum As Integer, iSatStatus As Integer)
+    Private Sub SetSBASSatellite(iSatNum As Integer, iSatStatus As Integer)
         Dim xTrack As SBASTrackingStateEntry
         Dim iIndex As Integer
 
@@ -705,7 +705,7 @@ Finished:
             ' satellite 7 to state 1.
             Dim sNum As String = getCSVField(0, sLine, "=").Replace("SBAS", "")
             Dim sDo As String = getCSVField(1, sLine, "=")
-            SetSBSSatelite(ToInt(sNum), ToInt(sDo))
+            SetSBASSatellite(ToInt(sNum), ToInt(sDo))
         Next
 
     End Sub
@@ -716,10 +716,10 @@ Finished:
     ''' </summary>
     Private Sub SaveSettings()
         Try
-            Dim sDevice As String
-            sDevice = GetMyDaldarixFolder() & "\K-GPSsettings.txt"
+            Dim sINIFile As String
+            sINIFile = GetMyDaldarixFolder() & "\K-GPSsettings.txt"
             Dim oWriter As StreamWriter
-            oWriter = New StreamWriter(sDevice)
+            oWriter = New StreamWriter(sINIFile)
             oWriter.WriteLine("SIMULATIONLAT=" & _GPSReceiver.SimulationSettings.Latitude.ToString("0.000000"))
             oWriter.WriteLine("SIMULATIONLNG=" & _GPSReceiver.SimulationSettings.Longitude.ToString("0.000000"))
             oWriter.WriteLine("SIMULATIONALT=" & _GPSReceiver.SimulationSettings.Altitude.ToString("0.000"))
@@ -1142,7 +1142,7 @@ Finished:
 
         _SSF.StartFeature(FeatureType.kPoint)
         ' Setting this ID is what lets NewPosition end the point once enough epochs are logged.
-        _sSSFFeattureBeingRecorded = sID
+        _sSSFFeatureBeingRecorded = sID
         Return True
 
     End Function
@@ -1152,16 +1152,16 @@ Finished:
 
         If Not _SSF.IsFeatureInProgress Then Return False
 
-        If _sSSFFeattureBeingRecorded = "" Then Return False
-        _SSF.EndFeature(_sSSFFeattureBeingRecorded)
+        If _sSSFFeatureBeingRecorded = "" Then Return False
+        _SSF.EndFeature(_sSSFFeatureBeingRecorded)
         ' Cleared so the point is saved once; later positions find no ID and skip the save.
-        _sSSFFeattureBeingRecorded = ""
+        _sSSFFeatureBeingRecorded = ""
         pelritoUtils.PlaySoundFile("Save.WAV")
         Return True
     End Function
 
     ''' <summary>
-    ''' Unlike StartAutoRecordSSFPoint, this clears _sSSFFeattureBeingRecorded. The feature
+    ''' Unlike StartAutoRecordSSFPoint, this clears _sSSFFeatureBeingRecorded. The feature
     ''' ends only on a call with bStart False and sID. Returns False when no session is open.
     ''' </summary>
     Public Function RecordSSFFeature(ByRef bStart As Boolean, ByVal bLinear As Boolean, ByVal sID As String) As Boolean
@@ -1171,7 +1171,7 @@ Finished:
             ' Listeners get the full epoch count at the start and 0 at the end.
             RaiseEvent ePPupdate(_iPPepochs)
             If _SSF.IsFeatureInProgress Then _SSF.CancelFeature()
-            _sSSFFeattureBeingRecorded = ""
+            _sSSFFeatureBeingRecorded = ""
             If bLinear Then
                 _SSF.StartFeature(FeatureType.kLinear)
             Else
@@ -1276,10 +1276,10 @@ Finished:
         Dim r As New Random
         ' Random.Next excludes its upper bound, so the id runs from 1000 to 9998. It tags both the
         ' request and the dialog title.
-        Dim iVal As String = r.Next(1000, 9999)
+        Dim sId As String = r.Next(1000, 9999)
         lnkDataBytes.Text = "????"
         lnkDataBytes.Refresh()
-        MessageBox.Show(getResponse("http://ping.example/ping.php?id=" & iVal), "ConectivityCheck:" & iVal)
+        MessageBox.Show(getResponse("http://ping.example/ping.php?id=" & sId), "ConectivityCheck:" & sId)
         lnkDataBytes.Text = "xxxx"
         lnkDataBytes.Refresh()
 
@@ -1353,7 +1353,7 @@ Finished:
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
+    Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
         ResetProcess()
     End Sub
 End Class
