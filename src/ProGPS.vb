@@ -76,7 +76,6 @@ Public Class ProGPS
             dataReader = New StreamReader(sFile, Encoding.Unicode)
             sR = dataReader.ReadToEnd
             dataReader.Close()
-            dataReader = Nothing
         Catch
             MessageBox.Show("xGetFileContents: " & sFile)
         End Try
@@ -87,10 +86,7 @@ Public Class ProGPS
     ''' with the listed prefix.
     ''' </summary>
     Private Function ZoneOK() As Boolean
-        Dim zone As TimeZone
-        Dim s As String
-        zone = TimeZone.CurrentTimeZone
-        s = zone.StandardName
+        Dim s As String = TimeZone.CurrentTimeZone.StandardName
         If s = "GMT" Then Return True
         If s = "GMT Standard Time" Then Return True
         If pelritoUtils.GetConfigSetting("COMPANY").ToUpper.StartsWith("LANVIVAN") Then Return True
@@ -186,8 +182,7 @@ Public Class ProGPS
         ' The interface must carry a GuidAttribute; without one attr is Nothing and attr.Value
         ' throws.
         Dim attr As GuidAttribute = CType(Attribute.GetCustomAttribute(interfaceType, GetType(GuidAttribute)), GuidAttribute)
-        Dim guid As New Guid(attr.Value)
-        Return guid
+        Return New Guid(attr.Value)
     End Function
 
     ''' <summary>
@@ -801,7 +796,6 @@ Finished:
     End Sub
 
     Public Sub pelritoLoadCoordTransformer()
-        Dim x As String
         Dim sXform As String = ""
         Dim sFile As String
 
@@ -818,8 +812,7 @@ Finished:
 
         Dim reader As StreamReader
         reader = New StreamReader(sFile)
-        x = reader.ReadToEnd
-        sXform = x
+        sXform = reader.ReadToEnd
         reader.Close()
 
         Try
@@ -1008,7 +1001,7 @@ Finished:
 
     Private Sub lnkSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSettings.Click
         ' Settings are saved only when the property pages return True.
-        If Not _GPSReceiver.ShowPropertyPages() = True Then Exit Sub
+        If Not _GPSReceiver.ShowPropertyPages() Then Exit Sub
         SaveSettings()
     End Sub
 
@@ -1336,10 +1329,10 @@ Finished:
     End Sub
 
     Private Sub ResetProcess()
-        Dim iReply As Integer
+        Dim iReply As MsgBoxResult
         iReply = MsgBox("The GPS has been inactive for more than 30secs." & Environment.NewLine & Environment.NewLine & "Reset GPS Receiver?", MsgBoxStyle.OkCancel, "Pro GPS")
-        ' MsgBox returns 1 for OK; any other answer leaves the receiver alone.
-        If iReply <> 1 Then Exit Sub
+        ' Any answer but OK leaves the receiver alone.
+        If iReply <> MsgBoxResult.Ok Then Exit Sub
 
         _GPSReceiver.StopTracking()
         _GPSReceiver.ResetGPSReceiver()
