@@ -6,7 +6,7 @@ Imports pelrito
 Public Class JobTests
     Private lat, lng, alt, x, y, z As Double
 
-    <Fact> Sub Job01_ShowControl()
+    <Fact> Sub ShowControl()
         Using h As New Host
             Assert.True(h.Find(Of Panel)("PanelInit").Visible)
             Assert.Equal("Initialising Pro GPS..", h.Text("Label4"))
@@ -17,7 +17,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job02_LoadGps_AppliesSettingsAndHooksEvents()
+    <Fact> Sub LoadGps_AppliesSettingsAndHooksEvents()
         Files(Sim & "MINELEV=30" & vbLf & "SBASMODE=" & CInt(SBASTrackingMode.kCustomTracking), sbas:="SBAS120=1" & vbLf & "SBAS124=0")
         Using h As New Host
             h.Gps.pelritoLoadGPS()
@@ -31,14 +31,14 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job03_LoadCoordinateSystem_ShowsEN()
+    <Fact> Sub LoadCoordinateSystem_ShowsEN()
         Files(Sim, Xml(Utm30))
         Using h As Host = New Host().Start()
             Assert.Equal({699330.98, 5710142.07}, h.Text("lblEN").Split(":"c).Select(Function(v) Math.Round(CDbl(v), 2)))
         End Using
     End Sub
 
-    <Fact> Sub Job04_StartTracking_FirstCallChecksLicence()
+    <Fact> Sub StartTracking_FirstCallChecksLicence()
         Files(Sim)
         Using h As New Host
             h.Gps.pelritoLoadGPS()
@@ -55,7 +55,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job05_LivePositionDisplay()
+    <Fact> Sub LivePositionDisplay()
         Files(Sim & "DIFSOURCE=" & CInt(DGPSSourceType.kSBAS), Xml(Utm30))
         Using h As Host = New Host().Start(2)
             Assert.Equal({"Auto", "6", "3.3m", "35.000", "0.0° 0.0m/s", "51.507200:-0.127600", "35.000", "1.3hdop", "-1b"},
@@ -67,7 +67,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job06_Timeout_BlanksLabels_ThenOffersReset()
+    <Fact> Sub Timeout_BlanksLabels_ThenOffersReset()
         Files(Sim)
         Using h As Host = New Host().Start()
             h.Gps.kdsStopTracking()
@@ -89,7 +89,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job07_ResetButton()
+    <Fact> Sub ResetButton()
         Files(Sim)
         Using h As Host = New Host().Start()
             h.Dialogs.Answers.Enqueue(DialogResult.Cancel)
@@ -104,7 +104,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job08_StopTracking()
+    <Fact> Sub StopTracking()
         Files(Sim & "DIFSOURCE=" & CInt(DGPSSourceType.kRTKCorrect))
         Using h As Host = New Host().Start()
             Assert.True(h.Receiver.IsExternalSourceConnected)
@@ -115,7 +115,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job09_Release()
+    <Fact> Sub Release()
         Files(Sim)
         Dim ssf As String = TempFile("release.ssf")
         Using h As Host = New Host().Start()
@@ -133,7 +133,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job10_LastPosition()
+    <Fact> Sub LastPosition()
         Files(Sim, Xml(Utm30))
         Using h As New Host
             Assert.False(h.Gps.pelritoRequestLastENZ(x, y, z))
@@ -146,7 +146,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job11_GridToWgs84()
+    <Fact> Sub GridToWgs84()
         Files(Sim, Xml(Utm30))
         Using h As New Host
             h.Gps.pelritoLoadCoordTransformer()
@@ -155,7 +155,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job12_BearingAndSpeed()
+    <Fact> Sub BearingAndSpeed()
         Files(Sim & "SIMULATIONRADS=20")
         Using h As New Host
             Assert.False(h.Gps.pelritoRequestBrgSpeed(x, y))
@@ -167,7 +167,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job13_AccuracyExtras()
+    <Fact> Sub AccuracyExtras()
         Files(Sim & "MINELEV=50")
         Using h As New Host
             Dim sats As Integer
@@ -179,7 +179,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job14_TrackLog()
+    <Fact> Sub TrackLog()
         Files(Sim, Xml(Utm30))
         Dim log As String = TempFile("track.log")
         Using h As Host = New Host().Start()
@@ -193,7 +193,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job15_SsfSession()
+    <Fact> Sub SsfSession()
         Files(Sim)
         Dim named As String = TempFile("session.ssf")
         Dim byDefault As String = TempFile("mobile" & Now.ToString("ddMMM") & ".SSF")
@@ -207,7 +207,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job16_AutoRecordedPoint_OneFilePerJob()
+    <Fact> Sub AutoRecordedPoint_OneFilePerJob()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "jobs" & Now.Ticks)).FullName
         Files(Sim, config:="PPCOUNT=3" & vbLf & "CURRENTJOB=" & Path.Combine(folder, "Site.job"))
         Using h As Host = New Host().Start()
@@ -226,7 +226,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job17_ManualFeatures()
+    <Fact> Sub ManualFeatures()
         Files(Sim)
         Dim ssf As String = TempFile("features.ssf")
         Using h As Host = New Host().Start()
@@ -245,7 +245,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job18_SettingsDialog_RoundTrip()
+    <Fact> Sub SettingsDialog_RoundTrip()
         Files(Sim)
         Dim settingsFile As String = Daldarix("K-GPSsettings.txt")
         Using h As New Host
@@ -276,7 +276,7 @@ Public Class JobTests
         Assert.Equal(sbas, File.ReadAllText(Daldarix("K-sbas.txt")))
     End Sub
 
-    <Fact> Sub Job19_SimulationDialog_StopsTrackingAroundIt()
+    <Fact> Sub SimulationDialog_StopsTrackingAroundIt()
         Files(Sim)
         Using h As Host = New Host().Start()
             Dim trackingInDialog As Boolean = True
@@ -288,7 +288,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job20_CoordinateSystemDialog_SavesTheChoice()
+    <Fact> Sub CoordinateSystemDialog_SavesTheChoice()
         Files(Sim)
         Using h As New Host
             h.Dialogs.Prepare = Sub(dialog) dialog.Controls.OfType(Of TextBox).Single().Text = Utm30
@@ -302,7 +302,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job21_VrsReconnect()
+    <Fact> Sub VrsReconnect()
         Files(Sim & "DIFSOURCE=" & CInt(DGPSSourceType.kRTKCorrect))
         ' The connectivity check goes to a closed port on this machine.
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:9")
@@ -324,7 +324,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job22_TabSwipe()
+    <Fact> Sub TabSwipe()
         Using h As New Host
             Dim tabs As TabControl = h.Find(Of TabControl)("myTabContainer")
             For Each swipe In {("TabPage1", 239, 1), ("TabPage2", 239, 2), ("TabPage4", 239, 3), ("TabPage3", 239, 3), ("TabPage3", 120, 3),
@@ -335,7 +335,7 @@ Public Class JobTests
         End Using
     End Sub
 
-    <Fact> Sub Job23_DebugLog()
+    <Fact> Sub DebugLog()
         Files(Sim)
         File.WriteAllText("/TSIP.txt", "old")
         Try
